@@ -555,11 +555,11 @@ Module CalveTia
         GetIntervalTime = t - stime
     End Function
     Public Sub Wait(ByVal WaitSeconds As Double, Optional ByVal Flg As Short = CShort(0))
-        Dim ntime As Double : ntime = Timer()
+        Dim ntime As Double : ntime = DateAndTime.Timer()
         'ﾀｲﾏ（秒)
         'ウェイトする秒数
         'ダイアログの結果　True:DoEvnetした False:ノーウェイト
-        Do While GetIntervalTime(ntime, Timer()) < WaitSeconds
+        Do While GetIntervalTime(ntime, DateAndTime.Timer()) < WaitSeconds
             ' With Flg 0, window messages are processed while waiting, so event handlers can run
             ' inside this call. Any other value spins the CPU.
             If Flg = 0 Then
@@ -573,16 +573,16 @@ Module CalveTia
     ''' further ones print nothing. There is no escape for a literal %, $ or ~.
     ''' </summary>
     Public Function Sprintf(ByVal lpTempl As String, _
-                            Optional ByVal lpP1 = Nothing, _
-                            Optional ByVal lpP2 = Nothing, _
-                            Optional ByVal lpP3 = Nothing, _
-                            Optional ByVal lpP4 = Nothing, _
-                            Optional ByVal lpP5 = Nothing, _
-                            Optional ByVal lpP6 = Nothing, _
-                            Optional ByVal lpP7 = Nothing, _
-                            Optional ByVal lpP8 = Nothing, _
-                            Optional ByVal lpP9 = Nothing, _
-                            Optional ByVal lpP10 = Nothing) As String
+                            Optional ByVal lpP1 As Object = Nothing, _
+                            Optional ByVal lpP2 As Object = Nothing, _
+                            Optional ByVal lpP3 As Object = Nothing, _
+                            Optional ByVal lpP4 As Object = Nothing, _
+                            Optional ByVal lpP5 As Object = Nothing, _
+                            Optional ByVal lpP6 As Object = Nothing, _
+                            Optional ByVal lpP7 As Object = Nothing, _
+                            Optional ByVal lpP8 As Object = Nothing, _
+                            Optional ByVal lpP9 As Object = Nothing, _
+                            Optional ByVal lpP10 As Object = Nothing) As String
         Dim cn As Short : cn = 1
         Dim bf As String : bf = ""
         Dim sf As String
