@@ -708,10 +708,12 @@ Module CalveTia
     ''' "\". Any error, including error 70, returns False.
     ''' </summary>
     Public Function IsWriteProtect(ByVal Drv As String) As Boolean
+        Dim fn As Integer
         Try
             'テスト用ファイルをオープンする
-            FileOpen(1, Drv & "Chk.txt", OpenMode.Output)
-            FileClose(1)
+            fn = FreeFile()
+            FileOpen(fn, Drv & "Chk.txt", OpenMode.Output)
+            FileClose(fn)
             'ファイルの削除
             Kill(Drv & "Chk.txt")
         Catch
@@ -1312,13 +1314,13 @@ Module CalveTia
             Success = CopyRegist(NewK, WorkK)
 
             '処理失敗時の処理
-            If Success = False Then Exit For
+            If Success = False Then WorkK.Close() : NewK.Close() : Exit For
 
             WorkK.Close() : NewK.Close()
         Next
 
         '失敗時、対象となるキーを削除する
-        If Success = False Then Des.DeleteSubKeyTree(Des.Name)
+        If Success = False Then Des.DeleteSubKeyTree(Key)
 
         CopyRegist = Success
     End Function

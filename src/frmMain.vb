@@ -36,7 +36,11 @@ Public Class frmMain
         ' This is counted before ConvData so that PerformStep, with Step 1, reaches Maximum on the
         ' last written line.
         pBar.Maximum = GetProgressMax(sPath)
+        ' The form is disabled while the loop lets it repaint, so no click can start a second
+        ' conversion or close the window in the middle of one.
+        Me.Enabled = False
         ConvData(sPath)
+        Me.Enabled = True
         Cursor = System.Windows.Forms.Cursors.Default
     End Sub
 
@@ -51,7 +55,7 @@ Public Class frmMain
         Dim sr As System.IO.StreamReader
 
         iMax = 0
-        fs = New System.IO.FileStream(FullPath, System.IO.FileMode.Open)
+        fs = New System.IO.FileStream(FullPath, System.IO.FileMode.Open, System.IO.FileAccess.Read, System.IO.FileShare.ReadWrite)
         sr = New System.IO.StreamReader(fs, System.Text.Encoding.GetEncoding("Shift-JIS"))
         Do
             sLine = sr.ReadLine
@@ -79,7 +83,7 @@ Public Class frmMain
         Dim sRecord As String
 
         Try
-            fs = New System.IO.FileStream(sPath, System.IO.FileMode.Open)
+            fs = New System.IO.FileStream(sPath, System.IO.FileMode.Open, System.IO.FileAccess.Read, System.IO.FileShare.ReadWrite)
             sr = New System.IO.StreamReader(fs, System.Text.Encoding.GetEncoding("Shift-JIS"))
 
             sLine = sr.ReadLine
@@ -100,12 +104,12 @@ Public Class frmMain
             End Select
 
             If iFlg > 0 Then
-                wFilePath = Replace(sPath, ".txt", "_seiko.txt")
+                wFilePath = System.IO.Path.ChangeExtension(sPath, Nothing) & "_seiko.txt"
                 ' Dir returns "" when no file matches, so the loop tries "(1)", "(2)" and so on
                 ' until a name is free.
                 While Dir(wFilePath) <> ""
                     i = i + 1
-                    wFilePath = Replace(sPath, ".txt", "_seiko(" & i.ToString & ").txt")
+                    wFilePath = System.IO.Path.ChangeExtension(sPath, Nothing) & "_seiko(" & i.ToString & ").txt"
                 End While
 
                 FLNO = FreeFile()
@@ -126,6 +130,7 @@ Public Class frmMain
                 pBar.Value = 0
             End If
         Catch ex As Exception
+            If FLNO > 0 Then FileClose(FLNO)
             MessageBox.Show(ex.Message, "ファイル変換エラー", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         Finally
             'クリーンアップ

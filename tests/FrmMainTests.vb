@@ -103,6 +103,38 @@ Public Class FrmMainTests
         Assert.Equal({"earlier"}, Written("points_seiko.txt"))
     End Sub
 
+    <Fact>
+    Public Sub ConvertReadsASourceOfAnyExtensionThatAnotherProgramHasOpen()
+        WriteSource(Row(30, "山田太郎"))
+        Dim csv = Path.ChangeExtension(source, "csv")
+        File.Move(source, csv)
+        form.txtFilePath.Text = csv
+        Using editor As New FileStream(csv, FileMode.Open, FileAccess.ReadWrite, FileShare.Read)
+            Assert.Equal({"処理終了: 変換処理が終了しました。"}, Press(form.cmdConv))
+        End Using
+        Assert.Equal({Converted(Row(30, "山田太郎"))}, Written("points_seiko.txt"))
+    End Sub
+
+    <Fact>
+    Public Sub ClicksDuringAConversionWaitForIt()
+        WriteSource(Enumerable.Repeat(Row(30, "山田太郎"), 200).ToArray())
+        form.txtFilePath.Text = source
+        Dim clicker As New Timer With {.Interval = 1}
+        AddHandler clicker.Tick,
+            Sub()
+                If form.pBar.Value = 0 OrElse form.pBar.Value = form.pBar.Maximum Then Exit Sub
+                clicker.Stop()
+                form.cmdConv.PerformClick()
+                form.cmdEnd.PerformClick()
+            End Sub
+        clicker.Start()
+        Assert.Equal({"処理終了: 変換処理が終了しました。"}, Press(form.cmdConv))
+        clicker.Dispose()
+        Assert.False(form.IsDisposed)
+        Assert.Equal(200, Written("points_seiko.txt").Length)
+        Assert.Equal({"points.txt", "points_seiko.txt"}, Directory.GetFiles(folder).Select(AddressOf Path.GetFileName).OrderBy(Function(n) n))
+    End Sub
+
     <Theory>
     <InlineData(28, "変換の必要のないファイル、もしくは変換済みファイルです。")>
     <InlineData(25, "ファイルの形式が正しくありません。")>
