@@ -779,15 +779,15 @@ Module CalveTia
             Exit Function
         End If
 
-        ' Buffer and size both use the value &H400 (1024), so longer values come back cut short.
-        strBuf = StrDup(PROCESS_QUERY_INFORMATION, vbNullChar)
+        ' Values longer than the 1024-character buffer come back cut short.
+        strBuf = StrDup(1024, vbNullChar)
         ' An empty file name reads from WIN.INI through the non-private API.
         If lpProFile <> "" Then
             Len = GetPrivateProfileString(lpSection, lpKeyName, "", strBuf, _
-                                        PROCESS_QUERY_INFORMATION, lpProFile)
+                                        1024, lpProFile)
         Else
             Len = GetProfileString(lpSection, lpKeyName, "", strBuf, _
-                                        PROCESS_QUERY_INFORMATION)
+                                        1024)
         End If
         ' The API returns a byte count for the ANSI buffer, which matches LeftA's byte width.
         GetProfile = LeftA(strBuf, Len)
