@@ -79,15 +79,14 @@ Module CalveTia
     'プロセスがアクティブか否かを調べる
     Public Function ActiveProccess(ByVal IDProcess As Integer) As Boolean
         Dim Ret As Integer
-        Dim bret As Boolean
 
         ' If OpenProcess fails, GetExitCodeProcess fails too and Ret stays 0, so an unknown or
         ' inaccessible process reads as not active.
         Dim hProc As Integer = OpenProcess(PROCESS_QUERY_INFORMATION, 1, IDProcess)
         'プロセスの終了コードを取得する
-        bret = CBool(GetExitCodeProcess(hProc, Ret))
+        GetExitCodeProcess(hProc, Ret)
         'ハンドルを閉じる
-        bret = CBool(CloseHandle(hProc))
+        CloseHandle(hProc)
 
         ' A running process reports the exit code STILL_ACTIVE (259).
         If Ret = STILL_ACTIVE Then
@@ -257,13 +256,11 @@ Module CalveTia
     ''' count, the last field is returned. An empty field between two separators comes back as "".
     ''' </summary>
     Public Function GetArgv(ByVal DataString As String, ByVal DataNo As Short, Optional ByVal ch As String = ",") As String
-        Dim Wk As String
         Dim n1, n2, Cnt As Short
         'カンマデータの切り分け関数
         '戻り値　：指定データ番号のデータ内容
         '引数　　：データ番号（１～）
 
-        Wk = DataString
         'データ数の計数
         Cnt = 0 : n2 = 0
         Do
@@ -554,7 +551,7 @@ Module CalveTia
         End If
         GetIntervalTime = t - stime
     End Function
-    Public Sub Wait(ByVal WaitSeconds As Double, Optional ByVal Flg As Short = CShort(0))
+    Public Sub Wait(ByVal WaitSeconds As Double, Optional ByVal Flg As Short = 0)
         Dim ntime As Double : ntime = DateAndTime.Timer()
         'ﾀｲﾏ（秒)
         'ウェイトする秒数
@@ -916,11 +913,11 @@ Module CalveTia
                 If Trim(strInt) <> "" Then
                     ToShort = CShort(strInt)
                 Else
-                    ToShort = CShort(0)
+                    ToShort = 0
                 End If
             End If
         Else
-            ToShort = CShort(0)
+            ToShort = 0
         End If
     End Function
     Public Function ToInt(ByVal strNum As String) As Integer
@@ -936,11 +933,11 @@ Module CalveTia
                 If Trim(strInt) <> "" Then
                     ToInt = CInt(strInt)
                 Else
-                    ToInt = CInt(0)
+                    ToInt = 0
                 End If
             End If
         Else
-            ToInt = CInt(0)
+            ToInt = 0
         End If
     End Function
     Public Function ToLng(ByVal strNum As String) As Long
@@ -957,11 +954,11 @@ Module CalveTia
                 If Trim(strInt) <> "" Then
                     ToLng = CLng(strInt)
                 Else
-                    ToLng = CLng(0)
+                    ToLng = 0
                 End If
             End If
         Else
-            ToLng = CLng(0)
+            ToLng = 0
         End If
     End Function
     Public Function ToSng(ByVal strNum As String) As Single
@@ -969,7 +966,7 @@ Module CalveTia
         If IsNumeric(strNum) Then
             ToSng = CSng(strNum)
         Else
-            ToSng = CSng(0)
+            ToSng = 0
         End If
     End Function
     '文字をAscii配列に変換する
