@@ -424,7 +424,7 @@ Module CalveTia
     Public Function MidA(ByVal Dt As String, ByVal SPos As Integer, Optional ByVal ln As Integer = -1) As String
         Dim MidAWork As String
         Dim i, Cnt, uc, j As Integer
-        Dim IsAplha As Boolean
+        Dim IsDoubleByte As Boolean
 
         If ln = -1 Then ln = LenA(Dt) - SPos + 1
         If ln > LenA(Dt) - SPos + 1 Then ln = LenA(Dt) - SPos + 1
@@ -439,9 +439,9 @@ Module CalveTia
         For j = 1 To Len(Dt)
             uc = Asc(Mid$(Dt, j, 1))
             If uc >= &H0 And uc <= &HFF Then
-                IsAplha = False
+                IsDoubleByte = False
             Else
-                IsAplha = True
+                IsDoubleByte = True
             End If
 
             ' START位置が２バイトの２バイト目のとき
@@ -455,16 +455,16 @@ Module CalveTia
             If i >= SPos And i <= SPos + ln - 1 Then
                 ' When a double-byte character starts on the last byte of the range, its second
                 ' byte would fall outside, so a space is emitted in its place.
-                If IsAplha And i + 2 = SPos + ln + 1 Then
+                If IsDoubleByte And i + 2 = SPos + ln + 1 Then
                     '長さ分抽出した場合
                     MidAWork = MidAWork & " "
                     Cnt = Cnt + 1
                 Else
                     MidAWork = MidAWork & Mid$(Dt, j, 1)
-                    Cnt = Cnt + IIf(IsAplha, 2, 1)
+                    Cnt = Cnt + IIf(IsDoubleByte, 2, 1)
                 End If
             End If
-            If IsAplha = False Then
+            If IsDoubleByte = False Then
                 i = i + 1
             Else
                 i = i + 2
