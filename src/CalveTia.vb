@@ -1309,11 +1309,10 @@ Module CalveTia
 
             '関連するサブキーを処理するため再帰的に呼び出す
             Success = CopyRegist(NewK, WorkK)
+            WorkK.Close() : NewK.Close()
 
             '処理失敗時の処理
-            If Success = False Then WorkK.Close() : NewK.Close() : Exit For
-
-            WorkK.Close() : NewK.Close()
+            If Success = False Then Exit For
         Next
 
         '失敗時、対象となるキーを削除する
